@@ -3,8 +3,8 @@ Imports System.IO
 Module Module1
 
     Function GetPixels(bmp As Bitmap) As IEnumerable(Of Color)
-        Return From x In Enumerable.Range(0, bmp.Width - 1)
-               From y In Enumerable.Range(0, bmp.Height - 1)
+        Return From x In Enumerable.Range(0, bmp.Width)
+               From y In Enumerable.Range(0, bmp.Height)
                Select bmp.GetPixel(y, x)
     End Function
 
@@ -32,12 +32,14 @@ Module Module1
     Sub Main()
         Dim picture As Image = Image.FromFile("Portrait.jpg")
         Dim bmp As New Bitmap(picture, 150, 150)
+        picture.Dispose()
         ' The chunk size must equal the inner range's count so each text line is one pixel row;
         ' these match only because the bitmap is square.
-        Dim png = From part In Chunk(GetChars(GrayScalePixles(GetPixels(bmp))), bmp.Width - 1)
+        Dim png = From part In Chunk(GetChars(GrayScalePixles(GetPixels(bmp))), bmp.Width)
                   Select String.Join("", part)
 
         Dim all = String.Join(vbCrLf, png)
+        bmp.Dispose()
         File.WriteAllText("test.txt", all)
 
     End Sub

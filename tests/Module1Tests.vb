@@ -23,7 +23,7 @@ Public Class Module1Tests
             Module1.Main()
 
             Dim lines = File.ReadAllText("test.txt").Split({vbCrLf}, StringSplitOptions.None)
-            Assert.Equal(149, lines.Length)
+            Assert.Equal(150, lines.Length)
             Assert.All(lines, Sub(line) Assert.Equal(lines.Length, line.Length))
             For i = 0 To Bands.Length - 1
                 Dim middle = CInt((i + 0.5) * 150 / Bands.Length)
