@@ -8,7 +8,7 @@ Module Module1
                Select bmp.GetPixel(y, x)
     End Function
 
-    Function GrayScalePixles(pixels As IEnumerable(Of Color)) As IEnumerable(Of Color)
+    Function GrayScalePixels(pixels As IEnumerable(Of Color)) As IEnumerable(Of Color)
         ' The weights sum to 1.0, so gray stays in 0..255; white (255,255,255) gives 255.
         Return pixels.Select(Function(p) New With {p, .g = 0.3 * p.R + 0.59 * p.G + 0.11 * p.B}).
             Select(Function(x) Color.FromArgb(CInt(x.g), CInt(x.g), CInt(x.g)))
@@ -35,7 +35,7 @@ Module Module1
         picture.Dispose()
         ' The chunk size must equal the inner range's count so each text line is one pixel row;
         ' these match only because the bitmap is square.
-        Dim png = From part In Chunk(GetChars(GrayScalePixles(GetPixels(bmp))), bmp.Width)
+        Dim png = From part In Chunk(GetChars(GrayScalePixels(GetPixels(bmp))), bmp.Width)
                   Select String.Join("", part)
 
         Dim all = String.Join(vbCrLf, png)

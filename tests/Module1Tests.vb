@@ -37,7 +37,7 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub GrayLevelsMapToCharactersOnBothSidesOfEachThreshold()
-        Dim grays = Module1.GrayScalePixles({Color.White, Color.Black, Color.FromArgb(10, 20, 30)}).ToArray()
+        Dim grays = Module1.GrayScalePixels({Color.White, Color.Black, Color.FromArgb(10, 20, 30)}).ToArray()
         Assert.Equal({255, 0, 18}, grays.Select(Function(p) CInt(p.R)))
         Assert.All(grays, Sub(p) Assert.True(p.R = p.G AndAlso p.G = p.B))
 
