@@ -35,10 +35,10 @@ Module Module1
         picture.Dispose()
         ' The chunk size must equal the inner range's count so each text line is one pixel row;
         ' these match only because the bitmap is square.
-        Dim png = From part In Chunk(GetChars(GrayScalePixels(GetPixels(bmp))), bmp.Width)
+        Dim lines = From part In Chunk(GetChars(GrayScalePixels(GetPixels(bmp))), bmp.Width)
                   Select String.Join("", part)
 
-        Dim all = String.Join(vbCrLf, png)
+        Dim all = String.Join(vbCrLf, lines)
         bmp.Dispose()
         File.WriteAllText("test.txt", all)
 
