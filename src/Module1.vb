@@ -3,9 +3,9 @@ Imports System.IO
 Module Module1
 
     Function GetPixels(bmp As Bitmap) As IEnumerable(Of Color)
-        Return From x In Enumerable.Range(0, bmp.Width)
-               From y In Enumerable.Range(0, bmp.Height)
-               Select bmp.GetPixel(y, x)
+        Return From y In Enumerable.Range(0, bmp.Width)
+               From x In Enumerable.Range(0, bmp.Height)
+               Select bmp.GetPixel(x, y)
     End Function
 
     Function GrayScalePixels(pixels As IEnumerable(Of Color)) As IEnumerable(Of Color)
